@@ -1,7 +1,9 @@
 using System;
 using MathNet.Numerics.Distributions;
 
-public class ScanStatistics
+namespace stats_csharp
+{
+public class sig
 {
 
     /// <summary>
@@ -548,4 +550,5 @@ public class ScanStatistics
         return (0.5 * (1.0 + sign * y));
     }
 
+}
 }
