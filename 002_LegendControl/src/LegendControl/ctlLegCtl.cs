@@ -141,9 +141,9 @@ namespace LegendControl
         public double reportPerPop { get { return pReportPerPop; } }
 
         /// <summary>
-        /// maxPop here is the cartogram's size in pixels. The getter returns a ratio: a 75-pixel
-        /// square over 40,000 pixels gives 0.14. The setter takes a percentage, so 10 over 40,000
-        /// pixels gives an area of 4,000 and a side of about 63.2.
+        /// maxPop here is the cartogram's size in pixels. Both take a percentage: a 75-pixel
+        /// square over 40,000 pixels gives 14.06, and 10 over 40,000 pixels gives an area of 4,000
+        /// and a side of about 63.2.
         /// </summary>
         public double maxSquarePct 
         {
@@ -151,7 +151,7 @@ namespace LegendControl
             {
                 double maxPop = totalPopulation() / popPerPixel();
                 double maxMapArea = pMaxSquareSize * pMaxSquareSize;
-                double pct = maxMapArea / maxPop;
+                double pct = 100 * maxMapArea / maxPop;
                 return pct; 
             }
 
@@ -484,7 +484,7 @@ namespace LegendControl
                 for (i = 0; i < numClasses - 2; i++)
                 {
                     pos += delta;
-                    int index = (int)Math.Floor(pos);
+                    int index = (int)Math.Ceiling(pos) - 1;
                     int index2 = index + 1;
                     double v1 = sortedRates[index];
                     double v2 = sortedRates[index2];
@@ -517,15 +517,16 @@ namespace LegendControl
                 pEventRate.CopyTo(sortedRates, 0);
                 Array.Sort(sortedRates, temp);
 
-                // With 10 rates and 4 classes, delta is 2.5. The positions 2.5, 5 and 7.5 floor to
-                // 2, 5 and 7, so the breaks fall midway between sorted rates 2/3, 5/6 and 7/8.
+                // A position counts the rates below its break. With 10 rates and 4 classes, delta
+                // is 2.5, and the positions 2.5, 5 and 7.5 put the breaks midway between sorted
+                // rates 2/3, 4/5 and 7/8.
                 double delta = ((double)pEventRate.Count()) / ((double)numClasses);
                 int i;
                 double pos = 0;
                 for (i = 0; i < numClasses - 1; i++)
                 {
                     pos += delta;
-                    int index = (int)Math.Floor(pos);
+                    int index = (int)Math.Ceiling(pos) - 1;
                     int index2 = index + 1;
                     double v1 = sortedRates[index];
                     double v2 = sortedRates[index2];
