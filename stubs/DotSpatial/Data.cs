@@ -1,9 +1,14 @@
 // A stand-in for DotSpatial's Data namespace: features with attribute rows, feature sets and
 // shapes, with only the members this project calls. Attributes are always held in memory.
+using System;
 using System.Collections.Generic;
 using System.Linq;
 using DotSpatial.Topology;
 using NetTopologySuite.Algorithm;
+using NetTopologySuite.IO.Esri;
+using NetTopologySuite.IO.Esri.Dbf;
+using NetTopologySuite.IO.Esri.Dbf.Fields;
+using NetTopologySuite.IO.Esri.Shapefiles.Readers;
 using Nts = NetTopologySuite.Geometries;
 
 namespace DotSpatial.Data
@@ -55,6 +60,49 @@ namespace DotSpatial.Data
         public FeatureSet(FeatureType featureType)
         {
             FeatureType = featureType;
+        }
+
+        /// <summary>
+        /// Reads a polygon shapefile: a column per attribute, numeric fields as double, and each
+        /// record's polygons as a feature.
+        /// </summary>
+        public static FeatureSet Open(string fileName)
+        {
+            FeatureSet fs = new FeatureSet(FeatureType.Polygon);
+            using (ShapefileReader reader = Shapefile.OpenRead(fileName))
+            {
+                foreach (DbfField field in reader.Fields)
+                {
+                    fs.DataTable.Columns.Add(field.Name, columnType(field.FieldType));
+                }
+                while (reader.Read())
+                {
+                    // A record of one part is a polygon, as elsewhere in the stand-in.
+                    Nts.Geometry g = reader.Geometry.NumGeometries == 1 ? reader.Geometry.GetGeometryN(0) : reader.Geometry;
+                    IFeature f = fs.AddFeature(Geometry.Wrap(g));
+                    foreach (DbfField field in reader.Fields)
+                    {
+                        ((Feature)f).DataRow[field.Name] = field.Value ?? DBNull.Value;
+                    }
+                }
+            }
+            return fs;
+        }
+
+        private static Type columnType(DbfType type)
+        {
+            switch (type)
+            {
+                case DbfType.Numeric:
+                case DbfType.Float:
+                    return typeof(double);
+                case DbfType.Logical:
+                    return typeof(bool);
+                case DbfType.Date:
+                    return typeof(DateTime);
+                default:
+                    return typeof(string);
+            }
         }
 
         public FeatureType FeatureType { get; }
