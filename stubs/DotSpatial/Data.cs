@@ -59,7 +59,6 @@ namespace DotSpatial.Data
     {
         public FeatureSet(FeatureType featureType)
         {
-            FeatureType = featureType;
         }
 
         /// <summary>
@@ -105,7 +104,6 @@ namespace DotSpatial.Data
             }
         }
 
-        public FeatureType FeatureType { get; }
         public System.Data.DataTable DataTable { get; } = new System.Data.DataTable();
         public List<IFeature> Features { get; } = new List<IFeature>();
 

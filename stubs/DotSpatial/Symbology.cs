@@ -1,5 +1,5 @@
 // A stand-in for DotSpatial's Symbology namespace: polygon categories with a filter expression
-// and colours, gathered in a scheme. Nothing draws them.
+// and a fill colour, gathered in a scheme. Nothing draws them.
 using System.Collections.Generic;
 using System.Drawing;
 
@@ -10,13 +10,9 @@ namespace DotSpatial.Symbology
         public PolygonCategory(Color fillColor, Color outlineColor, double outlineWidth)
         {
             FillColor = fillColor;
-            OutlineColor = outlineColor;
-            OutlineWidth = outlineWidth;
         }
 
         public Color FillColor { get; }
-        public Color OutlineColor { get; }
-        public double OutlineWidth { get; }
         public string FilterExpression { get; set; }
     }
 
