@@ -78,10 +78,10 @@ namespace DotSpatial.Data
                 {
                     // A record of one part is a polygon, as elsewhere in the stand-in.
                     Nts.Geometry g = reader.Geometry.NumGeometries == 1 ? reader.Geometry.GetGeometryN(0) : reader.Geometry;
-                    IFeature f = fs.AddFeature(Geometry.Wrap(g));
+                    Feature f = (Feature)fs.AddFeature(Geometry.Wrap(g));
                     foreach (DbfField field in reader.Fields)
                     {
-                        ((Feature)f).DataRow[field.Name] = field.Value ?? DBNull.Value;
+                        f.DataRow[field.Name] = field.Value ?? DBNull.Value;
                     }
                 }
             }
