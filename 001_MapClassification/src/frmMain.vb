@@ -5,7 +5,6 @@ Imports uncertainty
 Public Class frmMain
 
   Private pArgs As String()
-  Private pCartogram As FeatureSet
   Private pDomain As Feature
 
   ''' <summary>
@@ -46,7 +45,6 @@ Public Class frmMain
   Public Function setCartogram(fs As FeatureSet, popField As String, rateField As String) As Boolean
     If Not (fs.DataTable.Columns.Contains(popField) AndAlso fs.DataTable.Columns.Contains(rateField)) Then Return False
     If Not ctlLegCtl1.setCartogram(fs, popField, rateField) Then Return False
-    pCartogram = fs
     pDomain = utils.mergePolys(fs.Features)
     lstRegions.Items.Clear()
     For Each row As DataRow In fs.DataTable.Rows
@@ -65,12 +63,14 @@ Public Class frmMain
     Dim polys As New List(Of IFeature)
     Dim pop As Double = 0
     Dim events As Double = 0
+    Dim cartogram As FeatureSet = ctlLegCtl1.cartogramLayer.DataSet
     For Each i As Integer In lstRegions.SelectedIndices
-      Dim row As DataRow = pCartogram.DataTable.Rows(i)
+      Dim row As DataRow = cartogram.DataTable.Rows(i)
+      Dim regionPop As Double = row(ctlLegCtl1.popFieldID())
       names.Add(row(0).ToString)
-      polys.Add(pCartogram.GetFeature(i))
-      pop += row(ctlLegCtl1.popFieldID())
-      events += row(ctlLegCtl1.rateFieldID()) * row(ctlLegCtl1.popFieldID())
+      polys.Add(cartogram.GetFeature(i))
+      pop += regionPop
+      events += ctlLegCtl1.eventRate(i) * regionPop
     Next
     ctlScanWinInfo1.ID = String.Join(", ", names)
     ctlScanWinInfo1.pop = pop
