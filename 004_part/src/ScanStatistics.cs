@@ -282,6 +282,8 @@ public class sig
             double n_alpha2;
             n_alpha1 = 1;
             n_alpha2 = alphaTolerance;
+            int iters = 0;
+            int itersMax = 100;
 
             // A negative tolerance is clamped to zero, which then requires both ends to match
             // targetAlpha exactly.
@@ -291,9 +293,12 @@ public class sig
             }
 
             // Bisection keeps P_value_test below targetAlpha and P_value_base at or above it. The
-            // loop ends only when both ends are within alphaTolerance of the target.
+            // loop ends when both ends are within alphaTolerance of the target, or after 100
+            // halvings, by which the ends have met; a tolerance of zero, or a target inside a jump
+            // of the p-value, is never met.
             do
             {
+                iters += 1;
             // We find n as the midpoint between r_base and r_test.
                 n = (r_base + r_test) / 2.0;
 
@@ -314,7 +319,7 @@ public class sig
 
                 n_alpha1 = Math.Max(Math.Abs(P_value_test - targetAlpha), Math.Abs(P_value_base - targetAlpha));
                 
-            } while (!(n_alpha1 <= n_alpha2));
+            } while (!(n_alpha1 <= n_alpha2 || iters >= itersMax));
 
             // This is suggested as the output of the method in the paper.
             return n;

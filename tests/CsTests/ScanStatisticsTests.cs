@@ -1,4 +1,5 @@
 using System;
+using System.Threading.Tasks;
 using stats_csharp;
 using Xunit;
 
@@ -62,6 +63,10 @@ public class ScanStatisticsTests
         double r = sig.leastSigScanRate(P, R, p);
         Assert.True(r > R);
         Assert.Equal(0.05, sig.scanProbability(r * p, p, R * P, P), 3);
+        // A tolerance of zero can't be met; the search still ends at the same rate.
+        Task<double> exact = Task.Run(() => sig.leastSigScanRate(P, R, p, 0.05, false, 0));
+        Assert.True(exact.Wait(30000));
+        Assert.Equal(r, exact.Result, 6);
     }
 
     [Fact]
