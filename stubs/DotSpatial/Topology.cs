@@ -19,7 +19,6 @@ namespace DotSpatial.Topology
 
     public interface ILinearRing
     {
-        double Area { get; }
     }
 
     public interface IPoint
@@ -60,9 +59,6 @@ namespace DotSpatial.Topology
     public class LinearRing : Geometry, ILinearRing
     {
         internal LinearRing(Nts.LinearRing ring) : base(ring) { }
-
-        /// <summary>The area the ring encloses.</summary>
-        public override double Area { get { return NetTopologySuite.Algorithm.Area.OfRing(Nts.Coordinates); } }
     }
 
     public class Polygon : Geometry

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Drawing;
+using System.Globalization;
 using System.Linq;
 using System.Windows.Forms;
 using DotSpatial.Controls;
@@ -95,6 +96,25 @@ public class LegendControlTests : IDisposable
     }
 
     [Fact]
+    public void setCartogram_underACommaCulture_andWithTinyRates()
+    {
+        CultureInfo culture = CultureInfo.CurrentCulture;
+        CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+        try { Assert.True(host.load()); }
+        finally { CultureInfo.CurrentCulture = culture; }
+        // The filters still split the twelve regions into the six classes.
+        Assert.Equal(new[] { 6, 2, 1, 1, 1, 1 }, host.ctl.cartogramLayer.Symbology.Categories.Select(c => host.fs.DataTable.Select(c.FilterExpression).Length));
+
+        // Rates of about 2 in 10^12 are reported per 10^12, past the range of an int.
+        using (LegendHost tiny = new LegendHost())
+        {
+            foreach (DataRow row in tiny.fs.DataTable.Rows) { row["RATE"] = (double)row["RATE"] * 1e-9; }
+            Assert.True(tiny.load());
+            Assert.Equal("Rate per 1,000,000,000,000", tiny.legend.LegendTitle);
+        }
+    }
+
+    [Fact]
     public void setCartogram_refusesATextFieldOrNoMap()
     {
         Assert.False(host.ctl.setCartogram(host.fs, "NAME", "RATE"));
@@ -116,11 +136,17 @@ public class LegendControlTests : IDisposable
         Assert.Equal(4, host.ctl.numClasses());
         Assert.Equal(new[] { 0.0010, 0.00125, 0.00175, 0.0025, 0.0033 }, breaks().ToArray(), new Tolerance());
         Assert.Equal(new[] { 0.0011, 0.0014, 0.0022, 0.0029 }, Enumerable.Range(0, 4).Select(host.ctl.classAvgRate).ToArray(), new Tolerance());
+        // The colours span the four classes, not the six before.
+        assertColor(Color.Blue, host.ctl.classColor(0));
+        assertColor(Color.White, host.ctl.classColor(3));
 
         // Steps of 0.000575 from 0.001.
         Assert.True(host.ctl.classifyEqualInterval(4));
         Assert.Equal(new[] { 0.0010, 0.001575, 0.00215, 0.002725, 0.0033 }, breaks().ToArray(), new Tolerance());
         Assert.Equal(new[] { 0.00125, 0.0020, 0.0024, 0.00305 }, Enumerable.Range(0, 4).Select(host.ctl.classAvgRate).ToArray(), new Tolerance());
+        Assert.True(host.ctl.classifyEqualInterval(5));
+        assertColor(Color.White, host.ctl.classColor(2));
+        assertColor(Color.Red, host.ctl.classColor(4));
 
         Assert.False(host.ctl.classifyQuantile(12));
         Assert.False(host.ctl.classifyQuantileAboveAvg(12));
@@ -249,6 +275,13 @@ public class LegendControlTests : IDisposable
         host.scheme.colorScheme = single;
         Assert.False(host.scheme.Controls["btnLowColor"].Visible);
         assertColor(Color.Green, host.ctl.classColor(0));
+
+        // Set before the picker's Load, as a host's constructor would.
+        ctlColorScheme early = new ctlColorScheme();
+        early.colorScheme = sequential;
+        host.form.Controls.Add(early);
+        Assert.Equal(cColorGradient.eGradientType.sequential, early.colorScheme.schemeType);
+        Assert.False(early.Controls["btnMidColor"].Visible);
     }
 
     [Fact]
@@ -261,6 +294,10 @@ public class LegendControlTests : IDisposable
         Color half = g.gradientColor(15);
         Assert.InRange(half.R, 1, 254);
         Assert.Equal(half.R, half.B);
+        // A range of no width: the low colour below it, the high colour from it up.
+        g.setSequential(10, 10, Color.White, Color.Black);
+        assertColor(Color.White, g.gradientColor(9));
+        assertColor(Color.Black, g.gradientColor(10));
 
         g.setDiverging(0, 5, 10, Color.Blue, Color.White, Color.Red);
         assertColor(Color.White, g.gradientColor(5));

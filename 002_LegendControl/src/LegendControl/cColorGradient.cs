@@ -275,6 +275,8 @@ namespace LegendControl
 			
 			//get new color
 			double rate2 = (rate-lowVal)/(highVal-lowVal);
+			// A range of no width gives the low colour below it and the high colour from it up.
+			if (highVal == lowVal) { rate2 = (rate < highVal) ? 0 : 1; }
 			//midpoint method
 			double [] luv3 = new double[3];
 			for (int i=0; i<3;i++){

@@ -102,7 +102,9 @@ namespace LegendControl
             {
                 // Colours and values are set before the index because an index change raises
                 // schemeChanged, and listeners then read the new values. Setting the same scheme
-                // type again raises no event.
+                // type again raises no event. Before Load the combo is filled here, and Load keeps
+                // the type chosen.
+                if (cmbSchemeType.Items.Count == 0) { setSchemeTypeComboOptions(); }
                 lowColor = value.lowColor;
                 midColor = value.midColor;
                 highColor = value.highColor;
@@ -127,7 +129,7 @@ namespace LegendControl
 
         private void ctlColorScheme_Load(object sender, EventArgs e)
         {
-            setSchemeTypeComboOptions();
+            if (cmbSchemeType.Items.Count == 0) { setSchemeTypeComboOptions(); }
         }
 
         /// <summary>
@@ -150,16 +152,18 @@ namespace LegendControl
         /// </summary>
         private Color getUserColor()
         {
-            ColorDialog dlog = new ColorDialog();
-            DialogResult result = dlog.ShowDialog();
+            using (ColorDialog dlog = new ColorDialog())
+            {
+                DialogResult result = dlog.ShowDialog();
 
-            if (result == DialogResult.OK)
-            {
-                return dlog.Color;
-            }
-            else
-            {
-                return Color.Empty;
+                if (result == DialogResult.OK)
+                {
+                    return dlog.Color;
+                }
+                else
+                {
+                    return Color.Empty;
+                }
             }
         }
 

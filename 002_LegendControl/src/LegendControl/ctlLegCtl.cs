@@ -182,11 +182,15 @@ namespace LegendControl
 
             //rate falls between breaks; interpolate its class value
             double upper = classAvgRate(i);
-            double lower = classAvgRate(i-1);
+            // Empty classes in between (-1) are stepped over to the next class below with an
+            // average.
+            int j = i - 1;
+            while (j > 0 && classAvgRate(j) == -1) { j--; }
+            double lower = classAvgRate(j);
             // Linear between neighbouring class averages. With class 1 averaging 10 and class 2
             // averaging 20, a raw value of 15 gives 1.5. Results stay within 0 to numClasses()-1,
             // the range that updateColorSchemeValues gives the gradient.
-            double val = (i-1) + ((rawValue - lower) / (upper - lower));
+            double val = j + (i - j) * ((rawValue - lower) / (upper - lower));
             return val;
         }
 
@@ -534,6 +538,7 @@ namespace LegendControl
                 }
                 pClassBreaks.Add(maxRate());
                 assignClasses();
+                updateColorSchemeValues();
                 return true;
             }
             else
@@ -562,6 +567,7 @@ namespace LegendControl
                 }
                 pClassBreaks.Add(max);
                 assignClasses();
+                updateColorSchemeValues();
                 return true;
             }
             else
@@ -723,6 +729,7 @@ namespace LegendControl
                 StringFormat sf = new StringFormat();
                 sf.LineAlignment = StringAlignment.Center;
                 e.Graphics.DrawString(rateString(maxRate()), f, b, maxRateText, sf);
+                sf.Dispose();
             }
 
             Point minRateStart = new Point(maxRateStart.X, yEnd.Y);
@@ -735,6 +742,7 @@ namespace LegendControl
                 StringFormat sf = new StringFormat();
                 sf.LineAlignment = StringAlignment.Center;
                 e.Graphics.DrawString(rateString(minRate()), f, b, minRateText, sf);
+                sf.Dispose();
             }
 
             if (!double.IsNaN(overallRate()))
@@ -755,6 +763,7 @@ namespace LegendControl
                 StringFormat sf = new StringFormat();
                 sf.LineAlignment = StringAlignment.Center;
                 e.Graphics.DrawString(rateString(overallRate()), f, b, avgRateText, sf);
+                sf.Dispose();
 
                 int[] breakPos = new int[pClassBreaks.Count];
                 int i = -1;
@@ -795,12 +804,11 @@ namespace LegendControl
                         }
                     }
                 }
-
-                blackPen.Dispose();
-                redPen.Dispose();
-                f.Dispose();
-                b.Dispose();
             }
+            blackPen.Dispose();
+            redPen.Dispose();
+            f.Dispose();
+            b.Dispose();
         }
 
         protected void redrawLegend()
@@ -910,7 +918,7 @@ namespace LegendControl
             }//end of if statement
         }
 
-        protected int bestReportPop(double rate)
+        protected double bestReportPop(double rate)
         {
             int d = 0;
             // Picks the smallest power of ten that lifts the rate to at least 1. A rate of 0.0019
@@ -919,7 +927,7 @@ namespace LegendControl
             {
                 d++;
             }
-            return Convert.ToInt32(Math.Pow(10, d));
+            return Math.Pow(10, d);
         }
 
         protected void redrawMap()
@@ -950,7 +958,7 @@ namespace LegendControl
                             // b1 AND [f] < b2" and "[f] >= b2".
                             if (i > 0)
                             {
-                                s += "[" + fieldname + "]" + " >= " + bottom.ToString();
+                                s += "[" + fieldname + "]" + " >= " + bottom.ToString(System.Globalization.CultureInfo.InvariantCulture);
                             }
                             if (i > 0 & i < numClasses() - 1)
                             {
@@ -958,7 +966,7 @@ namespace LegendControl
                             }
                             if (i < numClasses() - 1)
                             {
-                                s = s + "[" + fieldname + "]" + " < " + top.ToString();
+                                s = s + "[" + fieldname + "]" + " < " + top.ToString(System.Globalization.CultureInfo.InvariantCulture);
                             }
                             categ.FilterExpression = s;
                             pc.AddCategory(categ);

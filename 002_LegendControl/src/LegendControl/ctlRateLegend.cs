@@ -365,14 +365,16 @@ namespace LegendControl
         protected int measureClassLabelWidth()
         {
             int wid = 0;
+            Graphics g = this.CreateGraphics();
             foreach (string lbl in pClassLabels)
             {
-                SizeF sz = this.CreateGraphics().MeasureString(lbl, pLabelFont);
+                SizeF sz = g.MeasureString(lbl, pLabelFont);
                 if (sz.Width > wid)
                 {
                     wid = Convert.ToInt32(sz.Width);
                 }
             }
+            g.Dispose();
             return wid;
         }
 
@@ -386,7 +388,9 @@ namespace LegendControl
 
         protected int titleHeight()
         {
-            int hit = Convert.ToInt16(this.CreateGraphics().MeasureString(pTitle, pTitleFont, titleWidth()).Height);
+            Graphics g = this.CreateGraphics();
+            int hit = Convert.ToInt16(g.MeasureString(pTitle, pTitleFont, titleWidth()).Height);
+            g.Dispose();
             return hit;
         }
 
@@ -481,7 +485,7 @@ namespace LegendControl
             if (classID > -1)
             {
                 // Pads the row by 2 pixels on each side so the fill shows around the square.
-                int top = classTop(e, classID) + classSymbolGap(e, classID) - 2;
+                int top = classTop(e, classID) - 2;
                 int width = Convert.ToInt16(pRecSizes.Max()) + pGapSize + pClassLabelWidth + 4;
                 int left = classSymbolLeft - 2;
                 int height = classHeight(classID) + 4;
@@ -542,6 +546,7 @@ namespace LegendControl
             g.PageUnit = GraphicsUnit.Pixel;
             string infoLbl = pClassLabels[classID];
             int hit = (int)g.MeasureString(infoLbl, pTitleFont, pClassLabelWidth).Height;
+            g.Dispose();
             return hit;
         }
 
@@ -673,6 +678,7 @@ namespace LegendControl
             sf.Alignment = StringAlignment.Near;
             sf.LineAlignment = StringAlignment.Center;
             e.Graphics.DrawString(pGrpText[grpID], pLabelFont, fill, r, sf);
+            sf.Dispose();
             fill.Dispose();
             
         }
@@ -686,6 +692,7 @@ namespace LegendControl
             sf.Alignment = StringAlignment.Near;
             sf.LineAlignment = StringAlignment.Center;
             e.Graphics.DrawString(pClassLabels[classID], pLabelFont, fill, location, sf);
+            sf.Dispose();
             fill.Dispose();
         }
 
@@ -699,6 +706,7 @@ namespace LegendControl
             sf.Alignment = StringAlignment.Far;
             sf.LineAlignment = StringAlignment.Center;
             e.Graphics.DrawString(pTitle, pTitleFont, fill, r, sf);
+            sf.Dispose();
             fill.Dispose();
         }
 

@@ -76,7 +76,7 @@ namespace uncertainty
                     {
 
                         ILinearRing hole = pol.Holes[j];
-                        double temp = hole.Area;
+                        double temp = new Polygon(hole).Area;
                         // E.g. with a merged area of 5000, holes of 5 or less are dropped and only
                         // larger ones kept.
                         if (temp > area0 / 1000)
@@ -114,7 +114,7 @@ namespace uncertainty
                 {
 
                     ILinearRing hole = pol.Holes[j];
-                    double temp = hole.Area;
+                    double temp = new Polygon(hole).Area;
                     if (temp > area0 / 1000)
                     {
                         holeL.Add(hole);
