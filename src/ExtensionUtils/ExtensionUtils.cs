@@ -13,21 +13,21 @@ namespace ExtensionUtils
         /// </summary>
         public static bool isNumeric(this System.Data.DataColumn dc)
         {
-            List<Type> intTypes = new List<Type>();
-            intTypes.Add(typeof(byte));
-            intTypes.Add(typeof(decimal));
-            intTypes.Add(typeof(double));
-            intTypes.Add(typeof(Int16));
-            intTypes.Add(typeof(Int32));
-            intTypes.Add(typeof(Int64));
-            intTypes.Add(typeof(sbyte));
-            intTypes.Add(typeof(Single));
-            intTypes.Add(typeof(UInt16));
-            intTypes.Add(typeof(UInt32));
-            intTypes.Add(typeof(UInt64));
+            List<Type> numericTypes = new List<Type>();
+            numericTypes.Add(typeof(byte));
+            numericTypes.Add(typeof(decimal));
+            numericTypes.Add(typeof(double));
+            numericTypes.Add(typeof(Int16));
+            numericTypes.Add(typeof(Int32));
+            numericTypes.Add(typeof(Int64));
+            numericTypes.Add(typeof(sbyte));
+            numericTypes.Add(typeof(Single));
+            numericTypes.Add(typeof(UInt16));
+            numericTypes.Add(typeof(UInt32));
+            numericTypes.Add(typeof(UInt64));
 
             // Compares Type by equality, so derived or wrapped types never match.
-            bool output = intTypes.Contains(dc.DataType);
+            bool output = numericTypes.Contains(dc.DataType);
 
             return output;
         }

@@ -203,8 +203,8 @@ namespace LegendControl
         /// </summary>
         private void cmbSchemeType_SelectedIndexChanged(object sender, EventArgs e)
         {
-            string colorScheme = cmbSchemeType.SelectedItem.ToString();
-            if (colorScheme == cColorGradient.eGradientType.singleColor.ToString())
+            string schemeTypeStr = cmbSchemeType.SelectedItem.ToString();
+            if (schemeTypeStr == cColorGradient.eGradientType.singleColor.ToString())
             {
                 lblLow.Visible = false;
                 lblHigh.Visible = false;
@@ -212,7 +212,7 @@ namespace LegendControl
                 btnMidColor.Visible = true;
                 btnHighColor.Visible = false;
             }
-            if (colorScheme == cColorGradient.eGradientType.sequential.ToString())
+            if (schemeTypeStr == cColorGradient.eGradientType.sequential.ToString())
             {
                 lblLow.Visible = true;
                 lblHigh.Visible = true;
@@ -220,7 +220,7 @@ namespace LegendControl
                 btnMidColor.Visible = false;
                 btnHighColor.Visible = true;
             }
-            if (colorScheme == cColorGradient.eGradientType.diverging.ToString())
+            if (schemeTypeStr == cColorGradient.eGradientType.diverging.ToString())
             {
                 lblLow.Visible = true;
                 lblHigh.Visible = true;

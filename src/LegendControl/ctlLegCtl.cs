@@ -45,11 +45,11 @@ namespace LegendControl
 
         private System.Drawing.Color pOutlineColor = System.Drawing.Color.Gray;
 
-        private int[] g;  //Specifies to which class bin each district has been assigned.
+        private int[] pDistrictClass;  //Specifies to which class bin each district has been assigned.
         private double[] pPop;
         private double[] pEventCount;
         private double[] pEventRate; //Event rate for each district.
-        private SortedSet<int>[] c;  //Specifies the districts that are assigned to each class bin.
+        private SortedSet<int>[] pClassDistricts;  //Specifies the districts that are assigned to each class bin.
         
         private DotSpatial.Data.FeatureSet pCartFS;
 
@@ -585,22 +585,22 @@ namespace LegendControl
             int numClasses = pClassBreaks.Count;
             int i = 0;
 
-            g = new int[n];
+            pDistrictClass = new int[n];
             // Holds one set per break, which is one more than the number of classes. The last set
             // always stays empty, and rawValueToClassValue relies on that when it reads
             // classAvgRate(numClasses()).
-            c = new SortedSet<int>[numClasses];
+            pClassDistricts = new SortedSet<int>[numClasses];
             for (i = 0; i < numClasses; i++)
             {
-                c[i] = new SortedSet<int>();
+                pClassDistricts[i] = new SortedSet<int>();
             }
 
             for (i = 0; i < n; i++)
             {
                 // Every rate lies in range because all classify methods use minRate() as the first
                 // break and maxRate() as the last.
-                g[i] = classAssignment(pEventRate[i], pClassBreaks);
-                c[g[i]].Add(i);
+                pDistrictClass[i] = classAssignment(pEventRate[i], pClassBreaks);
+                pClassDistricts[pDistrictClass[i]].Add(i);
             }
 
             return true;
@@ -615,14 +615,14 @@ namespace LegendControl
             if (pPop == null) { return -1; }
             if (pEventRate == null) { return -1; }
             if (classID < 0) { return -1; }
-            if (g == null) { return -1; }
-            if (c == null) { return -1; }
-            if (c[classID] == null) { return -1; } 
+            if (pDistrictClass == null) { return -1; }
+            if (pClassDistricts == null) { return -1; }
+            if (pClassDistricts[classID] == null) { return -1; } 
 
             double popSum = 0;
             double rateAndPopSum = 0;
             
-            foreach (int i in c[classID])
+            foreach (int i in pClassDistricts[classID])
             {
                 popSum += pPop[i];
                 rateAndPopSum += pPop[i] * pEventRate[i];
@@ -827,7 +827,7 @@ namespace LegendControl
                 // Classes are added from the highest down to the lowest.
                 for (i = numClasses() - 1; i >= 0; i--)
                 {
-                    double pulled = pClassBreaks.ElementAt(i);
+                    double bottom = pClassBreaks.ElementAt(i);
                     double top = pClassBreaks.ElementAt(i + 1);
                     double avgRate = classAvgRate(i);
                     double minPop;
@@ -890,14 +890,14 @@ namespace LegendControl
                             classLabel = rateString(avgRate);
                             break;
                         case eClassLabelStyle.breakVals:
-                            classLabel = rateString(pulled) + " - " + rateString(top);
+                            classLabel = rateString(bottom) + " - " + rateString(top);
                             break;
                         default:
                             classLabel = "";
                             break;
                     }
 
-                    Legend.addClass(pulled, top, sideLength, clsColor, classLabel); 
+                    Legend.addClass(bottom, top, sideLength, clsColor, classLabel); 
                 }//End of for loop
                
                 //Create spatial significance groups, for the sake of interpretation.
