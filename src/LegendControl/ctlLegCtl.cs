@@ -337,10 +337,9 @@ namespace LegendControl
             System.Drawing.Rectangle r = new System.Drawing.Rectangle(0,0,1,1);
             Extent e = pMap.PixelToProj(r);
             double pixelArea = e.Width * e.Height;
-            double totalArea = pTotalArea;
             // A pixel covering 100 x 100 map units is 10,000 units. A cartogram of 1e8 units then
             // spans 10,000 pixels, and a population of 5e6 gives 500 persons per pixel.
-            double areaRatio = totalArea / pixelArea; //Number of pixels in the whole cartogram.
+            double areaRatio = pTotalArea / pixelArea; //Number of pixels in the whole cartogram.
             double persInPix = totalPop / areaRatio; //Number of persons per pixel.
 
             return persInPix;
@@ -374,7 +373,7 @@ namespace LegendControl
             {
                 if (pEventCount != null)
                 {
-                    return ((double)pEventCount.Sum()) / ((double)pPop.Sum());
+                    return pEventCount.Sum() / pPop.Sum();
                 }
                 else
                 {
@@ -524,7 +523,7 @@ namespace LegendControl
                 // A position counts the rates below its break. With 10 rates and 4 classes, delta
                 // is 2.5, and the positions 2.5, 5 and 7.5 put the breaks midway between sorted
                 // rates 2/3, 4/5 and 7/8.
-                double delta = ((double)pEventRate.Count()) / ((double)numClasses);
+                double delta = (double)pEventRate.Count() / numClasses;
                 int i;
                 double pos = 0;
                 for (i = 0; i < numClasses - 1; i++)
@@ -665,7 +664,6 @@ namespace LegendControl
             if (value == breaks.Max) return breaks.Count - 2;
 
             int count = -1;
-            int breaksCount = breaks.Count;
             foreach (double d in breaks)
             {
                 if (value >= d)

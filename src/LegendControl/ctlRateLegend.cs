@@ -661,7 +661,6 @@ namespace LegendControl
             Pen pen = new Pen(Color.Black);
             Brush fill = new SolidBrush(pRecColors[classID]);
 
-            int wid = (int)rectangleSizes[classID];
             Rectangle r = classSymbolRec(e, classID);
             e.Graphics.FillRectangle(fill, r);
             e.Graphics.DrawRectangle(pen, r);

@@ -356,12 +356,10 @@ public class sig
 
         double Expected; // This is the value that r_i * p will take on, given our current R_i * P.
 
-        double Area_n; // The area of our new guess, Rate_n * P
         double P_value_n;
         double P_value_test;
         double P_value_base; // This should not change over the iterations.
         double N_alpha1; // Used in our iteration.
-        double N_alpha2; // Used in our iteration.
         double Diff;
 
         // The case count is held fixed while the zone size varies.

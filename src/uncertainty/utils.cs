@@ -25,8 +25,7 @@ namespace uncertainty
 
             DotSpatial.Topology.IGeometry clipRes = DotSpatial.Topology.Operation.Overlay.OverlayOp.Overlay(targetPoly, clipPoly, DotSpatial.Topology.Operation.Overlay.SpatialFunction.Intersection);
 
-            IBasicGeometry newPoly = clipRes as IBasicGeometry;
-            Feature newFeat = new Feature(newPoly);
+            Feature newFeat = new Feature(clipRes);
 
             return newFeat;
         }
@@ -39,7 +38,6 @@ namespace uncertainty
             //ref :http://dotspatial.codeplex.com/discussions/656177
 
             IGeometry lastPoly = null;
-            SpatialFunction sFun = SpatialFunction.Union;
             foreach (IFeature polyFeat in polyFeatList)
             {
                 if (lastPoly == null)
@@ -65,9 +63,7 @@ namespace uncertainty
                 List<Polygon> polyL = new List<Polygon>();
                 for (int i = 0; i < poly0.NumGeometries; i++)
                 {
-                    IGeometry thisPoly = (Geometry)poly0.GetBasicGeometryN(i);
-
-                    Polygon pol = (Polygon)thisPoly;
+                    Polygon pol = (Polygon)poly0.GetBasicGeometryN(i);
                     //remore significantly small holes
                     ILinearRing shell = pol.Shell;
                     List<ILinearRing> holeL = new List<ILinearRing>();
