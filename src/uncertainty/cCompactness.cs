@@ -72,28 +72,17 @@ namespace uncertainty
         /// </summary>
         public static double compactnessIndex_momentOfInertia(Feature polyFeat)
         {
-            //(0.1) copy feature to temporary feature set
-            //(0.2) convert feature set to map polygon layer
-            //(0.3) convert to shape
-            //(0.4) convert shape to geometry - mandatory
-            //(0.5) test cv + 9
-
-            //(0.1)
-            IBasicGeometry bg = polyFeat.BasicGeometry;  //mandatory?  surely working on a feature anyway?
+            //copy feature to temporary feature set
             FeatureSet fs = new FeatureSet(FeatureType.Polygon);
             fs.AddFeature((IBasicGeometry)polyFeat);
 
-            //(0.2)
-            MapPolygonLayer lm = new MapPolygonLayer(fs);  //mandatory?
-
-            //(0.3)
+            //convert to shape
             Shape s = new Shape(fs.GetFeature(0));
 
 
-            //(0.4)
+            //convert shape to geometry
             IGeometry g = s.ToGeometry();  //mandatory
 
-            //(0.5)
             int numVerts = s.Vertices.Count() / 2;
             double[] x1 = new double[numVerts];
             double[] y1 = new double[numVerts];
@@ -154,7 +143,6 @@ namespace uncertainty
             cog.X = -1.0 * cog.X / (6 * g.Area);
             cog.Y = -1.0 * cog.Y / (6 * g.Area);
 
-            DotSpatial.Topology.IPoint centroid = g.Centroid;
             double[] radius = new double[numVerts];
             double[] triRadius = new double[numVerts];
             for (int i = 0; i < numVerts; i++)

@@ -13,7 +13,6 @@ namespace DotSpatial.Topology
     public interface IGeometry : IBasicGeometry
     {
         double Area { get; }
-        IPoint Centroid { get; }
         IGeometry Union(IGeometry other);
     }
 
@@ -51,7 +50,6 @@ namespace DotSpatial.Topology
 
         public virtual double Area { get { return Nts.Area; } }
         public int NumGeometries { get { return Nts.NumGeometries; } }
-        public IPoint Centroid { get { return new Point(Nts.Centroid.X, Nts.Centroid.Y); } }
         public IGeometry Union(IGeometry other) { return Wrap(Nts.Union(((Geometry)other).Nts)); }
         public IBasicGeometry GetBasicGeometryN(int n) { return Wrap(Nts.GetGeometryN(n)); }
     }
