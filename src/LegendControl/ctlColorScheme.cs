@@ -68,12 +68,12 @@ namespace LegendControl
         {
             get
             {
-                // The getter can run before Load has filled the combo, in which case diverging at
-                // index 2 becomes the default.
+                // The getter can run before Load has filled the combo, in which case diverging
+                // becomes the default.
                 if (cmbSchemeType.Items.Count == 0)
                 {
                     setSchemeTypeComboOptions();
-                    cmbSchemeType.SelectedIndex = 2;
+                    cmbSchemeType.SelectedIndex = (int)cColorGradient.eGradientType.diverging;
                 }
                 cColorGradient gradient = new cColorGradient();
                 string schemeTypeStr = cmbSchemeType.SelectedItem.ToString();
@@ -133,8 +133,8 @@ namespace LegendControl
         }
 
         /// <summary>
-        /// Item order must stay single, sequential, diverging, because index 2 is assumed to be
-        /// diverging here and in colorScheme.
+        /// Item order must stay single, sequential, diverging, the order of eGradientType, because
+        /// an item's index is taken as its type's value here and in colorScheme.
         /// </summary>
         private void setSchemeTypeComboOptions()
         {
@@ -142,7 +142,7 @@ namespace LegendControl
             cmbSchemeType.Items.Add(cColorGradient.eGradientType.singleColor.ToString());
             cmbSchemeType.Items.Add(cColorGradient.eGradientType.sequential.ToString());
             cmbSchemeType.Items.Add(cColorGradient.eGradientType.diverging.ToString());
-            cmbSchemeType.SelectedIndex = 2;
+            cmbSchemeType.SelectedIndex = (int)cColorGradient.eGradientType.diverging;
         }
 
 
